@@ -28,7 +28,7 @@ Module Module1
             RegKeyValue = "ComponentId"
 
             Try
-                Dim kkey As RegistryKey = Registry.LocalMachine.OpenSubKey(RegValuePath, True)
+                Dim kkey As RegistryKey = Registry.LocalMachine.OpenSubKey(RegValuePath)
                 Dim FoundDeviceID As String
                 FoundDeviceID = kkey.GetValue(RegKeyValue)
                 kkey.Close()
