@@ -5,10 +5,8 @@ Module Module1
         Dim i As Integer
         Dim WoL_setting As Integer
         Dim KeyPath As String
-        Dim KeyValue As String
         Dim DeviceID As String
 
-        Dim rkey As RegistryKey = Registry.LocalMachine.OpenSubKey("System\CurrentControlSet\Control\Class\{4D36E972-E325-11CE-BFC1-08002BE10318}")
         i = 0
         KeyPath = ""
         DeviceID = ""
