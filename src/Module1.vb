@@ -11,7 +11,7 @@ Module Module1
         KeyPath = ""
         DeviceID = ""
 
-        ' Scans subkeys 0000 to 0050 in order and stops at the first whose ComponentId matches, so
+        ' Scans subkeys 0000 to 0050 in order and stops at the first whose ComponentId matches;
         ' "{0:0000}" turns 7 into "0007".
         Do
             'Scan for the exact Device ID
